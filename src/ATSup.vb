@@ -138,12 +138,14 @@ Inherits AT_DocumentosTransporte.StockMovement
 
         ' CliIns and ForIns write the same Item, so the last call wins.
         Me.Item = nif
+        Me.ItemElementName = AT_DocumentosTransporte.ItemChoiceType.CustomerTaxID
 
     End Sub
 
     Public Sub ForIns(ByVal nif As String)
 
         Me.Item = nif
+        Me.ItemElementName = AT_DocumentosTransporte.ItemChoiceType.SupplierTaxID
 
     End Sub
 
@@ -407,10 +409,9 @@ Public Class ATSup
 
     Public Sub CerPrp(ByVal cerPrilalio As String, ByVal cerPrilalioPwd As String, ByVal cerAT As String)
 
-        PrilalioCer = New X509Certificate2()
         ' Imports a password-protected certificate file with its private key. It serves as the TLS
         ' client certificate.
-        PrilalioCer.Import(cerPrilalio, cerPrilalioPwd, X509KeyStorageFlags.DefaultKeySet)
+        PrilalioCer = New X509Certificate2(cerPrilalio, cerPrilalioPwd, X509KeyStorageFlags.DefaultKeySet)
         ' Only this certificate's public key is used, to encrypt the Nonce.
         AT_ChvPub = New X509Certificate2(cerAT)
 

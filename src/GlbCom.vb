@@ -248,7 +248,7 @@ FimErr:
         TxtSbtExe = vs
     End Function
 
-    Public Sub TxtSbtKey(ByVal mo, ByRef vtx As String, ByRef txk As String, _
+    Public Sub TxtSbtKey(ByVal mo As Object, ByRef vtx As String, ByRef txk As String, _
                          ByRef txs As String)
         Dim nk, ipa As Integer
         Dim md As String
@@ -597,7 +597,7 @@ Fim:    TxtSepPos = pse
     ''' codes, and the rest comes back trimmed in adi. Example: "P,&lt;,2/1 X" sets mps "&lt;", msa
     ''' "2/1" and adi "X".
     ''' </summary>
-    Private Sub TxtSepOpc(ByVal mo, ByRef mps As String, ByRef mse As _
+    Private Sub TxtSepOpc(ByVal mo As Object, ByRef mps As String, ByRef mse As _
     String, ByRef msa As String, ByRef adi As String)
         Dim md As String
         Dim ipa As Integer
@@ -633,7 +633,7 @@ Fim:    TxtSepPos = pse
         adi = Trim(mdz)
     End Sub
 
-    Private Function TxtSepUso(ByVal mo, Optional ByRef mse As String = "", _
+    Private Function TxtSepUso(ByVal mo As Object, Optional ByRef mse As String = "", _
                                         Optional ByRef adi As String = "") As Object
         Dim tx1 As String = ""
         Dim txr As String = ""
@@ -813,7 +813,7 @@ Fim:    TxtSepPos = pse
         dig = Len(txi)
     End Sub
 
-    Public Sub TxtGrpCon(ByRef txb As String, ByRef ide As String, ByRef vl, _
+    Public Sub TxtGrpCon(ByRef txb As String, ByRef ide As String, ByRef vl As Object, _
                         Optional ByRef ok As Integer = 0)
         Dim txi, vs As String
         txi = "" : vs = ""
@@ -821,7 +821,7 @@ Fim:    TxtSepPos = pse
         Call VarSai(vs, vl)
     End Sub
 
-    Public Sub TxtGrpAct(ByRef txg As String, ByRef ide As String, ByRef vl)
+    Public Sub TxtGrpAct(ByRef txg As String, ByRef ide As String, ByRef vl As Object)
         Dim tx1 As String
         tx1 = "" : Call TxtCnv(vl, tx1) : Call TxtGrpSbt(txg, ide, tx1)
     End Sub
@@ -830,7 +830,7 @@ Fim:    TxtSepPos = pse
     ''' The tag is always removed first and written again only for non-empty trimmed text or a
     ''' non-zero number, so "" and 0 leave no tag.
     ''' </summary>
-    Public Sub TxtGrpAR(ByRef txg As String, ByRef ide As String, ByRef vl)
+    Public Sub TxtGrpAR(ByRef txg As String, ByRef ide As String, ByRef vl As Object)
         Dim vz As String
         Dim nv As Double
         vz = "" : Call TxtGrpEli(txg, ide)
@@ -911,7 +911,7 @@ Fim:    TxtSepPos = pse
     ''' one letter.
     ''' </summary>
     Public Sub TxtGrpSN(ByRef fx As String, ByRef ide As String, ByRef txo As _
-                 String, ByRef vl)
+                 String, ByRef vl As Object)
         Dim vz, tid As String
         vz = "" : tid = ""
         If fx = "A" Then
@@ -1024,7 +1024,7 @@ FimErr:
     ''' with positive dig pad with spaces. Example: 42 with 5 and "0" gives "00042", with -5 it
     ''' gives "42000", and -42 with 5 gives "  -42".
     ''' </summary>
-    Public Function NumCnvTxt(ByRef num, ByRef dig As Integer, ByRef ce As String, Optional ByRef ntx As String = "")
+    Public Function NumCnvTxt(ByRef num As Object, ByRef dig As Integer, ByRef ce As String, Optional ByRef ntx As String = "")
         Dim nda As Integer = Math.Abs(dig)
         Dim txa As String
         Dim vnm As Double
@@ -1105,7 +1105,7 @@ FimErr:
     ''' <summary>
     ''' vli is a floor on the result: 3 and 7 with vli 5 give 5.
     ''' </summary>
-    Public Function NumMinVli(ByVal vli, ByVal ParamArray arg() As Object)
+    Public Function NumMinVli(ByVal vli As Object, ByVal ParamArray arg() As Object)
         ' Devolve o minimo de uma serie de numeros, limitado inferiormente por vli
         On Error Resume Next
         Dim mx, ic As Integer
@@ -1293,7 +1293,7 @@ FimErr:
     ''' value.
     ''' </summary>
     Public Sub NumArrDec(ByRef ta As Integer, ByRef nd As Integer, _
-               ByRef vb As Object, Optional ByRef va = "")
+               ByRef vb As Object, Optional ByRef va As Object = "")
         Dim v1 As Double
         Dim tx1 As String
         tx1 = TxtCv(va) : v1 = vb

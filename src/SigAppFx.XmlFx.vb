@@ -193,7 +193,6 @@ Public Class XmlFx
         'create a validator and turn on validation event handling
         Dim fs As XmlTextReader = New XmlTextReader(Me.xmlFic)
         Dim validator As XmlValidatingReader = New XmlValidatingReader(fs)
-        validator.XmlResolver = Nothing
         validator.Schemas.Add(schemas)
 
         Try
@@ -333,6 +332,7 @@ Public Class XmlFx
         On Error Resume Next
         Dim a As Integer = cnt
         Dim b As Integer = cne
+        RaiseEvent CntExe(a, b)
         obCbk.Cbk_XmlFx_CntExe(a, b)
         cnt = a
         cne = b

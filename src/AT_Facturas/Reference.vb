@@ -499,6 +499,55 @@ Namespace AT_Facturas
     
     
     '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.0.30319.233"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://servicos.portaldasfinancas.gov.pt/faturas/")>  _
+    Public Enum InvoiceType
+        
+        '''<remarks/>
+        FT
+        
+        '''<remarks/>
+        FS
+        
+        '''<remarks/>
+        NC
+        
+        '''<remarks/>
+        ND
+    End Enum
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.0.30319.233"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://servicos.portaldasfinancas.gov.pt/faturas/")>  _
+    Public Enum InvoiceStatus
+        
+        '''<remarks/>
+        N
+        
+        '''<remarks/>
+        A
+    End Enum
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.0.30319.233"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://servicos.portaldasfinancas.gov.pt/faturas/", IncludeInSchema:=false)>  _
+    Public Enum ItemChoiceType
+        
+        '''<remarks/>
+        CreditAmount
+        
+        '''<remarks/>
+        DebitAmount
+    End Enum
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.1")>  _
+    Public Delegate Sub RegisterInvoiceCompletedEventHandler(ByVal sender As Object, ByVal e As RegisterInvoiceCompletedEventArgs)
+    
+    '''<remarks/>
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.1"),  _
      System.Diagnostics.DebuggerStepThroughAttribute(),  _
      System.ComponentModel.DesignerCategoryAttribute("code")>  _
