@@ -51,7 +51,7 @@ Module GlbCom
         VarSai(n, ncp)
     End Sub
 
-    Public Sub TxtArrJun(ByVal mo, ByVal sep, ByVal txa, ByVal vtx, Optional ByVal ncp = 0)
+    Public Sub TxtArrJun(ByVal mo, ByVal sep, ByVal txa, ByRef vtx, Optional ByRef ncp = 0)
         Dim i, ns As Integer
         Dim md As String
         Dim vs As String = ""

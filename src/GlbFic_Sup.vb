@@ -320,7 +320,7 @@ Public Class GlbFic_Sup
         Return pse
     End Function
 
-    Friend Sub CmpSep(ByRef dfi As Object, ByVal cmp As GlbCom.TypeFicCmp, Optional ByRef sep As Object = "")
+    Friend Sub CmpSep(ByRef dfi As Object, ByRef cmp As GlbCom.TypeFicCmp, Optional ByRef sep As Object = "")
 #Region "Separa nomes"
         Dim dba As String
         Dim drv As String = ""
@@ -616,9 +616,8 @@ erAuto_Txt_Reg:
             Case "LTX"
                 vlrR = obTxLer.ReadLine()
             Case "CMP"
-                ' Read() returns a character code, so assigning it to the String vlrR gives its
-                ' digits: reading "A" yields "65", not "A".
-                vlrR = obTxLer.Read()
+                ' Read() returns the next character's code; ChrW gives that character back.
+                vlrR = ChrW(obTxLer.Read())
             Case Else
                 ls = 0
         End Select

@@ -33,8 +33,8 @@ Public Class ATTests
 
     Private ReadOnly srv As ServidorAT
     Private Shared num As Integer
-    Private Shared ReadOnly Cli As String = AppDomain.CurrentDomain.BaseDirectory & "cliente.pfx"
-    Private Shared ReadOnly AtCer As String = AppDomain.CurrentDomain.BaseDirectory & "at.cer"
+    Private Shared ReadOnly Cli As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "cliente.pfx")
+    Private Shared ReadOnly AtCer As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "at.cer")
 
     Public Sub New(ByVal s As ServidorAT)
         srv = s
