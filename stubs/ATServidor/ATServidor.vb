@@ -74,10 +74,10 @@ Public Class Servidor
             estado = 500
             Return Falha(-9, "Pedido que não é XML: " & ex.Message)
         End Try
-        Dim erro As String = Autenticar(doc)
-        If erro <> "" Then
+        Dim falhaSeg As String = Autenticar(doc)
+        If falhaSeg <> "" Then
             estado = 500
-            Return Falha(CInt(erro.Split(" "c)(0)), erro.Substring(erro.IndexOf(" "c) + 1))
+            Return falhaSeg
         End If
         Dim corpo As XmlElement = CType(Nodo(doc.DocumentElement, "Body"), XmlElement)
         Dim op As XmlElement = If(corpo Is Nothing, Nothing, CType(corpo.SelectSingleNode("*"), XmlElement))
@@ -90,11 +90,11 @@ Public Class Servidor
     ''' <summary>
     ''' Reads Security/UsernameToken. The Nonce is the 128-bit key, RSA-encrypted (PKCS#1 v1.5) with
     ''' this server's public key; Password and Created are AES-128 ECB with that key. Returns "" when
-    ''' the user, password and time fit, else "code reason".
+    ''' the user, password and time fit, else the fault that says why.
     ''' </summary>
     Private Function Autenticar(ByVal doc As XmlDocument) As String
         Dim tok As XmlNode = Nodo(doc.DocumentElement, "UsernameToken")
-        If tok Is Nothing Then Return "-1 Falta o cabeçalho Security/UsernameToken"
+        If tok Is Nothing Then Return Falha(-1, "Falta o cabeçalho Security/UsernameToken")
         Dim senha, criacao As String
         Try
             Dim aes As Aes = Aes.Create()
@@ -104,14 +104,14 @@ Public Class Servidor
             senha = Decifrar(aes, Nodo(tok, "Password").InnerText)
             criacao = Decifrar(aes, Nodo(tok, "Created").InnerText)
         Catch ex As Exception
-            Return "-2 Cabeçalho de segurança ilegível: " & ex.Message
+            Return Falha(-2, "Cabeçalho de segurança ilegível: " & ex.Message)
         End Try
-        If Nodo(tok, "Username").InnerText <> utz OrElse senha <> pwd Then Return "-3 Utilizador ou senha inválidos"
+        If Nodo(tok, "Username").InnerText <> utz OrElse senha <> pwd Then Return Falha(-3, "Utilizador ou senha inválidos")
         Dim quando As Date
         If Not Date.TryParseExact(criacao, "yyyy-MM-dd'T'HH:mm:ss.fff'Z'", Globalization.CultureInfo.InvariantCulture,
                                   Globalization.DateTimeStyles.AdjustToUniversal Or Globalization.DateTimeStyles.AssumeUniversal, quando) _
            OrElse Math.Abs((Date.UtcNow - quando).TotalMinutes) > 5 Then
-            Return "-4 Data de criação fora do prazo de 5 minutos: " & criacao
+            Return Falha(-4, "Data de criação fora do prazo de 5 minutos: " & criacao)
         End If
         Return ""
     End Function

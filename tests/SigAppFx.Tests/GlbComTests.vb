@@ -230,6 +230,10 @@ Public Class GlbComTests
         VarCnvLva("a,b", lva, nop)
         Assert.Equal(New Object() {Nothing, "a", "b"}, lva)
         Assert.Equal(2, nop)
+        Dim txt As Object = ""
+        VarSaiLva(New Object() {"", "x", "y"}, txt, nop)
+        Assert.Equal("x,y|2", txt & "|" & nop)
+        VarSaiNum(3.7, t) : Assert.Equal(3, t)
     End Sub
 
     <Fact>
