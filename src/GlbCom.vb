@@ -135,14 +135,14 @@ Module GlbCom
                     If InStr(txe, ch) = 0 Then vs = vs + ch
                 Next
             Case "<"
-                ipa = 1
+                ipa = ntx + 1
                 For cvt = 1 To ntx
                     ch = Mid(vtx, cvt, 1)
                     If InStr(txe, ch) = 0 Then ipa = cvt : Exit For
                 Next
                 vs = Mid(vtx, ipa)
             Case ">"
-                vs = vtx
+                vs = ""
                 For cvt = ntx To 1 Step -1
                     ch = Mid(vtx, cvt, 1)
                     If InStr(txe, ch) = 0 Then ipa = cvt : vs = Left(vtx, ipa) : Exit For
@@ -211,7 +211,7 @@ FimErr:
         'Pesquisa a posicao dos separadores
         ipa = InStr(txb, tx1)
         If ipa > 0 Then
-            ipb = InStr(ipa, txb, sey)
+            ipb = InStr(ipa + ls, txb, sey)
         Else
             ok = 0
         End If
@@ -621,11 +621,11 @@ Fim:    TxtSepPos = pse
         md1 = TxtAjc(md1)
         Select Case md1
             Case "P"     'Separa em Partes Anterior e Posterior ao Separador
-                md = "P"
+                mse = "P"
             Case "S"     'Separa em Partes Posterior e Anterior ao Separador
-                md = "P"
+                mse = "S"
             Case "N"     'Separa na primeira string contendo digitos
-                md = "N"
+                mse = "N"
             Case Else
                 mps = ">" : mse = "N" : msa = "1/2"
         End Select
@@ -1419,12 +1419,14 @@ FIMCAMP:
 
         Dim lgc As Long
         Dim dbl, dbt As Double
+        ' The destination's type is taken before vs is reset, which would make it Integer.
+        Dim tv As Integer = VarType(vs)
 
         On Error Resume Next
 
         vs = 0
         dbl = NumCv(vo) : Call NumArrDec(0, 0, dbl, dbt) : lgc = Int(dbl)
-        Select Case VarType(vs)
+        Select Case tv
             Case 3 : vs = lgc   'INTEGER
             Case 20 : vs = lgc  'LONG
             Case 4 : vs = dbl   'SINGLE

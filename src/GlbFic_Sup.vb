@@ -69,14 +69,14 @@ Public Class GlbFic_Sup
         sdi = SepDirUsa(sep)
 #End Region
 #Region "Prmeir jutar o adicional"
-        dbaAjt = SepDirAjt("D-", dba, "")
-        adiAjt = SepDirAjt("E-", adi, "")
+        dbaAjt = SepDirAjt("D-", dba, sdi)
+        adiAjt = SepDirAjt("E-", adi, sdi)
 #End Region
 #Region "Adiciona a base"
         pth = GlbCom.TxtJun("SEP", sdi, dbaAjt, adiAjt)
 #End Region
 #Region "Segudno remover as redundancias, para evitar problemas de confuzao"
-        pth = SepDirAjt("D-", pth, "")
+        pth = SepDirAjt("D-", pth, sdi)
 #End Region
 #Region "Caso seja so com drive deixa o separador"
         ' "C:" alone names the current folder on that drive, so a drive-only result gets the
@@ -243,6 +243,8 @@ Public Class GlbFic_Sup
         If sl2 = "\\" Then
             ps1 = InStr(3, dfi, "\")
             ps2 = InStr(ps1 + 1, dfi, "\")
+            ' Host and share with nothing after them ("\\srv\dados") are all drive.
+            If ps2 = 0 Then ps2 = Len(dfi) + 1
             drv = Left(dfi, ps2 - 1)
             sfi = Mid(dfi, ps2 + 1)
         End If
@@ -509,8 +511,8 @@ erAuto:
 
 
     ''' <summary>
-    ''' Writers are flushed before closing. ok is -1 when no open kind is recorded. On Error Resume
-    ''' Next hides close failures, so ok stays 1.
+    ''' Writers are flushed before closing. ok is -1 when no open kind is recorded, and 0 when the
+    ''' flush or close fails with an IOException (a full disk), with its text in erDes.
     ''' </summary>
     Public Sub FicFec(Optional ByRef ok = 0)
 #Region "Fecha o ficheros"
@@ -530,6 +532,7 @@ erAuto:
             Case Else
                 ls = -1
         End Select
+        If TypeOf Err.GetException() Is IOException Then ls = 0 : erDes = Err.Description
 #End Region
 #End Region
 

@@ -154,6 +154,8 @@ Public Class XmlFx
 
         Me.xsdFic = xsdFic
         Me.xmlFic = xmlFic
+        ' Busy from here, so a second call before the worker starts is refused.
+        _XsdValExe = True
         If async Then
             ThreadPool.QueueUserWorkItem(AddressOf XmlLerVal)
         Else
@@ -187,19 +189,19 @@ Public Class XmlFx
 
         _XsdValExe = True
         Dim schemas As XmlSchemaCollection = New XmlSchemaCollection()
-        'Add schema
-        schemas.Add(Nothing, Me.xsdFic)
 
         'create a validator and turn on validation event handling
         Dim fs As XmlTextReader = New XmlTextReader(Me.xmlFic)
         Dim validator As XmlValidatingReader = New XmlValidatingReader(fs)
-        validator.Schemas.Add(schemas)
 
         Try
 
             AddHandler validator.ValidationEventHandler, AddressOf ValidationCallBack
             '
             ReDim _XsdValErr(0)
+            'Add schema
+            schemas.Add(Nothing, Me.xsdFic)
+            validator.Schemas.Add(schemas)
 
             'rotina de instanciacao do array de linhas do ficheiro
             ReDim _Xml(100000)
@@ -262,6 +264,10 @@ Public Class XmlFx
 
 
         Catch e As Exception
+            ' A schema that does not load or a file that is not well-formed ends the scan with its
+            ' error, numbered with the line reached.
+            ReDim Preserve _XsdValErr(UBound(_XsdValErr) + 1)
+            _XsdValErr(UBound(_XsdValErr)) = Right("00000000" & (fs.LineNumber - cntInv), 8) & ": " & e.Message
         Finally
             ' Trims the copy to the last stored line. A read failure ends the scan but keeps the
             ' lines read so far.

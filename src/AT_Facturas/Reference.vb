@@ -21,8 +21,8 @@ Namespace AT_Facturas
         Private useDefaultCredentialsSetExplicitly As Boolean
         
         ''' <summary>
-        ''' Holds the body of the last response whose status was not 200 (OK). RegisterInvoice reads
-        ''' the fault from here.
+        ''' Holds the body of the current call's response when its status was not 200 (OK).
+        ''' RegisterInvoice clears it before each call and reads the fault from here.
         ''' </summary>
         Public xmlRes As String
         
@@ -93,13 +93,16 @@ Namespace AT_Facturas
             Dim faultCode As String
             Dim faultString As String
             Try
+                xmlRes = Nothing
                 ' The returned element is RegisterInvoiceResponseElem in the faturas namespace.
                 results = Me.Invoke("RegisterInvoice", New Object() {RegisterInvoiceElem})
                 res = CType(results(0),RegisterInvoiceResponseType)
             Catch ex As System.Exception
-                ' On any failure the fault body captured in GetWebResponse is parsed. The first
-                ' faultcode and faultstring become ReturnCode and ReturnMessage. The faultcode
-                ' must convert to Integer, and errors while parsing here reach the caller.
+                ' On a failure with a fault body captured in GetWebResponse, that body is parsed.
+                ' The first faultcode and faultstring become ReturnCode and ReturnMessage. The
+                ' faultcode must convert to Integer, and errors while parsing here reach the
+                ' caller. A failure with no body (no answer at all) reaches the caller as it is.
+                If String.IsNullOrEmpty(xmlRes) Then Throw
                 Dim doc As System.Xml.XmlDocument = New System.Xml.XmlDocument
                 doc.LoadXml(xmlRes)
                 faultCode = doc.GetElementsByTagName("faultcode")(0).InnerText

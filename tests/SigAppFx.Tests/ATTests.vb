@@ -136,6 +136,11 @@ Public Class ATTests
         Assert.Equal("KO", at.FacEnv(Fatura(at)))
         Assert.Equal("-3", at.AT_ResCod)
         Assert.Equal("Utilizador ou senha inválidos", at.AT_ResMsg)
+        ' A fault answers its own call only: a later call with no answer fails.
+        Dim fat As New AT_Facturas.faturas With {.Url = srv.Url}
+        Assert.Contains("Falta o cabeçalho", fat.RegisterInvoice(Fatura(at)).ReturnMessage)
+        fat.Url = "http://127.0.0.1:1/"
+        Assert.ThrowsAny(Of Exception)(Function() fat.RegisterInvoice(Fatura(at)))
     End Sub
 
     <Fact>

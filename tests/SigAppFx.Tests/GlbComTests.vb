@@ -27,6 +27,8 @@ Public Class GlbComTests
         Assert.Equal("|abc", v1 & "|" & v2)
         TxtSep2vG(">", "P", "1/2", "abc", "=", v1, v2)
         Assert.Equal("abc|", v1 & "|" & v2)
+        TxtSepExe("S", "a=b", "=", v1, v2)
+        Assert.Equal("b|a", v1 & "|" & v2)
         Assert.Equal(4, TxtSepPos("R", "a.b.c", "."))
         Assert.Equal(2, TxtSepPos(">", "a.b.c", "."))
         v = "abcdef" : TxtSepDig(v, -2, vs)
@@ -63,11 +65,14 @@ Public Class GlbComTests
         Assert.Equal("  ab", TxtCarEli("2", "  ab  ", " "))
         Assert.Equal("ab", TxtCarEli("<>", "  ab  ", " "))
         Assert.Equal("  ab  ", TxtCarEli("9", "  ab  ", " "))
+        Assert.Equal("|", TxtCarEli("<", "   ", " ") & "|" & TxtCarEli(">", "   ", " "))
         Dim a As Object = "", s As Object = "", r As Object = "", n As Object = 0
         TxtSbtPrp("ab<x>cd", "<,>", a, s, r, n)
         Assert.Equal("ab|x|cd|1", a & "|" & s & "|" & r & "|" & n)
         TxtSbtPrp("abx>cd", "<,>", a, s, r, n)
         Assert.Equal("abx>cd|||0", a & "|" & s & "|" & r & "|" & n)
+        TxtSbtPrp("a""b""c", """,""", a, s, r, n)
+        Assert.Equal("a|b|c|1", a & "|" & s & "|" & r & "|" & n)
         Assert.Equal("C:\dir\f", TxtJun("SEP", "\", "C:\dir\", "f"))
         Assert.Equal("C:\dir\f", TxtJun("sep", "\", "C:\dir", "f"))
         Assert.Equal("f", TxtJun("SEP", "\", "", "f"))
@@ -233,7 +238,7 @@ Public Class GlbComTests
         Dim txt As Object = ""
         VarSaiLva(New Object() {"", "x", "y"}, txt, nop)
         Assert.Equal("x,y|2", txt & "|" & nop)
-        VarSaiNum(3.7, t) : Assert.Equal(3, t)
+        VarSaiNum(3.7, t) : Assert.Equal(3.7, t)
     End Sub
 
     <Fact>

@@ -49,6 +49,8 @@ Public Class GlbFicTests
         Dim drv As Object = "", sfi As Object = ""
         Assert.Equal("\\srv\dados", f.DrvSep("\\srv\dados\a.txt", drv, sfi))
         Assert.Equal("a.txt", sfi)
+        f.DrvSep("\\srv\dados", drv, sfi)
+        Assert.Equal("\\srv\dados|", drv & "|" & sfi)
         Assert.Equal("C", f.DrvSep("C:\x\a.txt", drv, sfi))
         Assert.Equal("\x\a.txt", sfi)
         f.DrvSep("x\a.txt", drv, sfi)
@@ -113,6 +115,11 @@ Public Class GlbFicTests
         Dim exi As Object = 0
         GlbCom.FicExi(fic, exi) : Assert.Equal(1, exi)
         GlbCom.FicExi(fic & ".nao", exi) : Assert.Equal(0, exi)
+        ' A write that cannot reach the disk (it is full) is not reported as saved.
+        f.RegOpcFic("/dev/full")
+        f.FicAbr("O", ok) : f.Txt_Reg("LTX", "x", ok)
+        f.FicFec(ok) : Assert.Equal(0, ok)
+        Assert.NotEmpty(f.erDes)
     End Sub
 
     <Fact>

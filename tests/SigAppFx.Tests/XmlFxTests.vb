@@ -86,6 +86,21 @@ Public Class XmlFxTests
     End Sub
 
     <Fact>
+    Sub J9_xml_mal_formado_e_xsd_que_nao_carrega_dao_erro()
+        Dim f As String() = Ficheiros("malformado", 2)
+        File.WriteAllText(f(1), File.ReadAllText(f(1)).Replace("</Lista>", "</List>"))
+        Dim x As Object = CreateObject("SigAppFx.XmlFx")
+        Assert.True(x.XsdVal(f(0), f(1)))
+        Assert.Equal(1, Sit(x, "NUM.ERR"))
+        Dim e As Object = ""
+        x.ConErr(1, e) : Assert.StartsWith("00000009: ", e)
+        File.WriteAllText(f(0), "<xs:schema")
+        Assert.True(x.XsdVal(f(0), f(1)))
+        Assert.Equal(1, Sit(x, "NUM.ERR"))
+        Assert.Equal(0, Sit(x, "SIT.EXE"))
+    End Sub
+
+    <Fact>
     Sub J10_callback_e_evento_a_cada_n_linhas_e_no_fim()
         Dim f As String() = Ficheiros("nci", 4)
         Dim x As New XmlFx
@@ -105,6 +120,7 @@ Public Class XmlFxTests
         Dim c As New Cbk With {.Xml = x, .Parar = 20}
         x.RegObCbk(c) : x.RegNciEve(10)
         Assert.True(x.XsdVal(f(0), f(1), True))
+        Assert.False(x.XsdVal(f(0), f(1), True))
         Assert.True(c.Fim.WaitOne(30000))
         Assert.Equal({"10/0/1", "20/0/1", "20/0/0"}, c.Chamadas)
         Assert.Equal(20, Sit(x, "NUM.LIN"))
