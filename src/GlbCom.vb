@@ -719,14 +719,14 @@ Fim:    TxtSepPos = pse
         Select Case tv
             ' "S", "SI" and "SIM" in any case count as yes. Other text keeps its value from Val,
             ' so "1" is yes and "abc" is 0.
-            Case 8
+            Case vbString
                 vz = ve
                 vz = TxtAjc(vz)
                 If vz = "S" Then snc = 1
                 If vz = "SI" Then snc = 1
                 If vz = "SIM" Then snc = 1
             ' Booleans need their own case because True converts to -1 as a number, not 1.
-            Case 11
+            Case vbBoolean
                 If ve = True Then snc = 1 Else snc = 0
             ' Every other type is yes only when it converts to exactly 1.
             Case Else
@@ -938,7 +938,7 @@ Fim:    TxtSepPos = pse
                         As Integer, Optional ByRef lg As String = "")
         Dim ii, ff, md As String
         Dim ipa, ipb, ipc, ipay As Integer
-        If lg = "" Then md = StrDup(2, Chr(34)) Else md = lg
+        If lg = "" Then md = StrDup(2, ControlChars.Quote) Else md = lg
         ii = Left(md, 1) : ff = Mid(md, 2, 1)
         ipa = InStr(pIni, tx, ii)
         If ipa = 0 Then pIni = 0 : pFim = 0 : Exit Sub
@@ -1427,18 +1427,18 @@ FIMCAMP:
         vs = 0
         dbl = NumCv(vo) : Call NumArrDec(0, 0, dbl, dbt) : lgc = Int(dbl)
         Select Case tv
-            Case 3 : vs = lgc   'INTEGER
-            Case 20 : vs = lgc  'LONG
-            Case 4 : vs = dbl   'SINGLE
-            Case 5 : vs = dbl   'DOUBLE
-            Case 6 : vs = dbl   'CURRENCY
-            Case 7 : vs = 0    'DATA
-            Case 8 : vs = TxtCv(vo)               'STRING
-            Case 9 : vs = 0
-            Case 11 : vs = lgc
-            Case 12 : vs = dbl  'VARIANT
-            Case 14 :
-            Case 17 : vs = lgc 'BYTE
+            Case vbInteger : vs = lgc
+            Case vbLong : vs = lgc
+            Case vbSingle : vs = dbl
+            Case vbDouble : vs = dbl
+            Case vbCurrency : vs = dbl
+            Case vbDate : vs = 0
+            Case vbString : vs = TxtCv(vo)
+            Case vbObject : vs = 0
+            Case vbBoolean : vs = lgc
+            Case vbVariant : vs = dbl
+            Case vbDecimal :
+            Case vbByte : vs = lgc
             Case Else : vs = dbt
         End Select
     End Sub
@@ -1570,9 +1570,7 @@ FIMCAMP:
 
     ''' <summary>
     ''' tpm codes are found anywhere in the text, and later checks win: "SNC" also contains "SN", so
-    ''' it ends as Yes/No/Cancel. Values are MsgBoxStyle flags: 48 exclamation, 32 question, 64
-    ''' information, 16 critical; 4 Yes/No, 0 OK, 3 Yes/No/Cancel, 1 OK/Cancel; 256 and 512 make the
-    ''' second or third button the default.
+    ''' it ends as Yes/No/Cancel.
     ''' </summary>
     Public Sub MsgUtz(ByVal tpm, ByVal tit, ByVal msg, Optional ByRef res = 0)
 
@@ -1581,31 +1579,31 @@ FIMCAMP:
         vtx = MsgSbtSep(msg)
         If InStr(tpm, "_B") > 0 Then Beep()
 
-        If InStr(tpm, "!") > 0 Then cnf = 48
-        If InStr(tpm, "?") > 0 Then cnf = 32
-        If InStr(tpm, "I") > 0 Then cnf = 64
-        If InStr(tpm, "X") > 0 Then cnf = 16
-        If InStr(tpm, "SN") > 0 Then btz = 4
-        If InStr(tpm, "CNF") > 0 Then btz = 0
-        If InStr(tpm, "SNC") > 0 Then btz = 3
-        If InStr(tpm, "SC") > 0 Then btz = 1
+        If InStr(tpm, "!") > 0 Then cnf = vbExclamation
+        If InStr(tpm, "?") > 0 Then cnf = vbQuestion
+        If InStr(tpm, "I") > 0 Then cnf = vbInformation
+        If InStr(tpm, "X") > 0 Then cnf = vbCritical
+        If InStr(tpm, "SN") > 0 Then btz = vbYesNo
+        If InStr(tpm, "CNF") > 0 Then btz = vbOKOnly
+        If InStr(tpm, "SNC") > 0 Then btz = vbYesNoCancel
+        If InStr(tpm, "SC") > 0 Then btz = vbOKCancel
 
-        If InStr(tpm, "2") > 0 Then acs = 256
-        If InStr(tpm, "3") > 0 Then acs = 512
-        If acs = 0 Then acs = 0
+        If InStr(tpm, "2") > 0 Then acs = vbDefaultButton2
+        If InStr(tpm, "3") > 0 Then acs = vbDefaultButton3
+        If acs = 0 Then acs = vbDefaultButton1
 
         If cnf = 0 Then
-            cnf = 64
+            cnf = vbInformation
         End If
         mda = cnf + btz + acs
 
         ' OK and Yes give 1, No gives 0 and Cancel gives -1; any other answer leaves res as it
         ' was.
         Select Case MsgBox(vtx, mda, tit)
-            Case 1 : res = 1
-            Case 2 : res = -1
-            Case 6 : res = 1
-            Case 7 : res = 0
+            Case vbOK : res = 1
+            Case vbCancel : res = -1
+            Case vbYes : res = 1
+            Case vbNo : res = 0
         End Select
     End Sub
 
@@ -1639,7 +1637,7 @@ FIMCAMP:
     Public Function MsgSbtSL(ByVal msg, Optional ByRef sai = "")
         Dim txp, vrf As String
         Dim vs As String = ""
-        txp = "|" : vrf = Chr(13) & Chr(10)
+        txp = "|" : vrf = vbCrLf
         vs = TxtSbtExe(msg, txp, vrf)
         Call VarSai(vs, sai)
         MsgSbtSL = vs
@@ -1650,7 +1648,7 @@ FIMCAMP:
         Dim txp, vrf As String
         Dim vs As String = ""
 
-        txp = "»" : vrf = Chr(9)
+        txp = "»" : vrf = vbTab
         vs = TxtSbtExe(msg, txp, vrf)
         Call VarSai(vs, sai)
         MsgSbtTab = vs

@@ -256,7 +256,7 @@ Public Class XmlFx
 
                     Case XmlNodeType.Text
                         _Xml(cne) &= fs.Value
-                        If sitHsh = 1 And InStr(fs.Value, Chr(10)) Then sitHsh = 2
+                        If sitHsh = 1 And InStr(fs.Value, vbLf) Then sitHsh = 2
 
                 End Select
 
@@ -294,7 +294,7 @@ Public Class XmlFx
         ReDim Preserve _XsdValErr(idx)
 
         ' Quotes the line as it is stored so far, and only when it is not blank.
-        If Trim(_Xml(nli)) <> "" Then msg = " (" & Chr(34) & "..." & Trim(_Xml(nli)) & "..." & Chr(34) & ")"
+        If Trim(_Xml(nli)) <> "" Then msg = " (" & ControlChars.Quote & "..." & Trim(_Xml(nli)) & "..." & ControlChars.Quote & ")"
 
         _XsdValErr(idx) = Right("00000000" & nli, 8) & ": " & e.Message & msg
 
