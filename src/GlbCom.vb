@@ -27,7 +27,7 @@ Module GlbCom
     ''' contents of txa. Any other mode leaves only txa(0) and a count of 0.
     ''' </summary>
     Public Sub TxtArrSep(ByVal mo, ByVal sep, ByVal vtx, ByRef txa, Optional ByRef ncp = 0)
-        Dim i, ls, ns, n As Integer
+        Dim ls, ns, n As Integer
         Dim md, se, sy, txr As String
         Dim vs As String = ""
         Dim tv As Integer = VarType(txa)
@@ -189,7 +189,7 @@ FimErr:
 
     Public Sub TxtSbtPrp(ByRef txb, ByRef sep, ByRef txa, ByRef txs, _
                           ByRef txr, Optional ByRef nds = 0)
-        Dim sey, tx1, a1, b1 As String
+        Dim sey, tx1 As String
         Dim ls, nd, ipa, ipb, ipc, ncd As Integer
         Dim ok As Integer
         '       Separa um texto em tres partes, entre dois delimitadores.
@@ -389,7 +389,7 @@ FimErr:
         '       vs1  - Parte 1
         '       vs2  - Parte 2
         Dim lns, ipa, pts As Integer
-        Dim ok, tx1, tx2 As String
+        Dim tx1, tx2 As String
         'Separacao num unico separador
         tx1 = "" : tx2 = ""
         lns = Len(sep)
@@ -599,7 +599,6 @@ Fim:    TxtSepPos = pse
     ''' </summary>
     Private Sub TxtSepOpc(ByVal mo As Object, ByRef mps As String, ByRef mse As _
     String, ByRef msa As String, ByRef adi As String)
-        Dim md As String
         Dim ipa As Integer
 
         '   Rotina que PRE-PROCESSA as diferentes opcoes
@@ -767,8 +766,8 @@ Fim:    TxtSepPos = pse
     ''' as a number when it is numeric. Example: "VOP:Off,On" returns "On" for "S".
     ''' </summary>
     Public Function TxtSN(ByRef vop, Optional ByRef mre = "01")
-        Dim txc(), sni, vz, md, vf, n1, n2, n3, tx1 As String
-        Dim cvt, nb As Integer
+        Dim sni, vz, md, vf, n1, n2, tx1 As String
+        Dim cvt As Integer
         Dim sal As Object
         sni = "" : tx1 = "" : n1 = "" : n2 = "" : 'Valores de Entrada
         ' TxtSimNao runs twice so cvt holds the 0/1 answer and sni, being a string, the
@@ -1537,9 +1536,9 @@ FIMCAMP:
     ''' </summary>
     Public Sub VarCnvLva(ByVal txo, ByRef lva, Optional ByRef nop = 0, Optional ByVal sep = ",")
         'string para array
-        Dim txa, tx1 As String
+        Dim txa As String
         Dim argv() As String
-        Dim nd, tip, ip As Integer
+        Dim nd, ip As Integer
         txa = ""
         ReDim argv(0)
         Call TxtCnv(txo, txa)
@@ -1575,7 +1574,7 @@ FIMCAMP:
     Public Sub MsgUtz(ByVal tpm, ByVal tit, ByVal msg, Optional ByRef res = 0)
 
         Dim vtx As String
-        Dim mda, btz, tip, cnf, acs As Integer
+        Dim mda, btz, cnf, acs As Integer
         vtx = MsgSbtSep(msg)
         If InStr(tpm, "_B") > 0 Then Beep()
 

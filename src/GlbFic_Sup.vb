@@ -27,7 +27,6 @@ Public Class GlbFic_Sup
 
 
     Public Function DbgFx(ByRef arg)
-        Dim lgr As Object = ""
         Dim ret As Object = arg & " - " & TimeOfDay()
         Return ret
     End Function

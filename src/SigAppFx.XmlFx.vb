@@ -42,7 +42,6 @@ Public Class XmlFx
     End Function
 
     Function DbgFx(ByRef arg As Object) As Object
-        Dim msg As Object = ""
         DbgFx = arg & " - " & TimeOfDay
     End Function
 
