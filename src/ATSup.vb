@@ -175,7 +175,7 @@ Inherits AT_DocumentosTransporte.StockMovement
 
         ' Grows the array by one on each call, keeping lines in insertion order.
         Array.Resize(Me.Line, xLin + 1)
-        Me.Line.SetValue(lin, xLin)
+        Me.Line(xLin) = lin
 
     End Sub
 
@@ -286,7 +286,7 @@ Inherits AT_Facturas.RegisterInvoiceType
         End If
 
         Array.Resize(Me.Line, xLin + 1)
-        Me.Line.SetValue(lin, xLin)
+        Me.Line(xLin) = lin
 
     End Sub
 
@@ -526,8 +526,6 @@ Public Class ATSup
 
         ' Usa Xml, PublicKey, Cryptography, Convert e Nonce
 
-        Dim PubKyB64 As String
-
         Dim rnd As New RNGCryptoServiceProvider()
         ' Upper bound 15, so 16 bytes: one 128-bit value used as the symmetric key, as the IV and
         ' as the Nonce.
@@ -551,16 +549,12 @@ Public Class ATSup
 
         Dim rsacsp As New RSACryptoServiceProvider()
 
-        PubKyB64 = atPubKey.PublicKey.Key.ToXmlString(False)
-
-
         '// Use the Rsa Public Key to encrypt the symectric key 
-        rsacsp.FromXmlString(PubKyB64)
+        rsacsp.FromXmlString(atPubKey.PublicKey.Key.ToXmlString(False))
 
         ' fOAEP False selects PKCS#1 v1.5 padding. The receiver must decrypt with the same padding
         ' to recover the key.
-        Dim entries As [Byte]() = rsacsp.Encrypt(nonce, False)
-        Dim nonceEnc As String = Convert.ToBase64String(entries)
+        Dim nonceEnc As String = Convert.ToBase64String(rsacsp.Encrypt(nonce, False))
 
 
 

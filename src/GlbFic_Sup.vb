@@ -93,8 +93,7 @@ Public Class GlbFic_Sup
     End Function
 
     Public Function PathGer(ByVal ParamArray arg()) As Object
-        Dim retLgr As String = PathSdi(arg)
-        Return retLgr
+        Return PathSdi(arg)
     End Function
 
     ''' <summary>

@@ -335,12 +335,10 @@ Public Class XmlFx
     Private Sub EveExe_CntExe(ByVal cnt As Long, ByVal cne As Long)
         ' A missing callback object or method is ignored.
         On Error Resume Next
-        Dim a As Integer = cnt
-        Dim b As Integer = cne
-        RaiseEvent CntExe(a, b)
-        obCbk.Cbk_XmlFx_CntExe(a, b)
-        cnt = a
-        cne = b
+        Dim nli As Integer = cnt
+        Dim ner As Integer = cne
+        RaiseEvent CntExe(nli, ner)
+        obCbk.Cbk_XmlFx_CntExe(nli, ner)
 
     End Sub
 
