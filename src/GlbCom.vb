@@ -470,12 +470,12 @@ FimErr:
         '       vtx  - Variavel a ser atualizada (Output)
         '       sep  - Separador
         '       jun  - Texto a ser concatenado
-        Dim ok, vs, tx As String
-        vs = "" : tx = "" : ok = ""
-        TxtCnv(vtx, vs) : TxtCnv(sep, tx) : TxtCnv(jun, ok)
-        If ok <> "" Then
+        Dim txj, vs, tx As String
+        vs = "" : tx = "" : txj = ""
+        TxtCnv(vtx, vs) : TxtCnv(sep, tx) : TxtCnv(jun, txj)
+        If txj <> "" Then
             If vs <> "" Then vs = vs + tx
-            vs = vs + ok
+            vs = vs + txj
         End If
         Call VarSai(vs, vtx)
     End Sub
@@ -1049,19 +1049,19 @@ FimErr:
 
     Public Function NumTxtGen(ByVal mo, ByVal num, ByVal dig, ByVal ce)
         Dim nde As Integer
-        Dim acm, tx2, mod01 As String
-        tx2 = "" : acm = TxtCv(ce) : mod01 = TxtCv(num) : nde = Abs(dig)
+        Dim acm, tx2, ntx As String
+        tx2 = "" : acm = TxtCv(ce) : ntx = TxtCv(num) : nde = Abs(dig)
         Select Case TxtAjc(mo)
             Case "<"
                 ' Right keeps the last nde characters, so a longer number loses its leading
                 ' digits: 123456 at width 3 gives "456".
-                tx2 = Right(StrDup(nde, acm) + mod01, nde)
+                tx2 = Right(StrDup(nde, acm) + ntx, nde)
             Case "<,-"
-                tx2 = Right(StrDup(nde, " ") + mod01, nde)
+                tx2 = Right(StrDup(nde, " ") + ntx, nde)
             Case ">"
-                tx2 = Left(mod01 + StrDup(nde, acm), nde)
+                tx2 = Left(ntx + StrDup(nde, acm), nde)
             Case Else
-                tx2 = mod01
+                tx2 = ntx
         End Select
         NumTxtGen = tx2
     End Function
