@@ -974,7 +974,7 @@ Fim:    TxtSepPos = pse
         Dim vi As Object
         Dim vz, vr As String : vz = "" : vr = ","
         mx = UBound(arg)
-        '------------------ -------------- Fase 1. Executa as extracoes dos texto
+        '------------------ -------------- Executa as extracoes dos texto
         For ic = 0 To mx
             vi = arg(ic)
             If VarType(vi) = vbString Then
@@ -2270,9 +2270,8 @@ FimErrArr:
     End Function
 
 #End Region 'Gera Identificador Global (GUID)
-#Region "3. Estruturas Definidas Formato Exclusivo do Sistema"
+#Region "Estruturas Definidas Formato Exclusivo do Sistema"
 
-    '3.1. Famílias
         Structure TypeFicCmp
             '   Este type é usado por Fatos e Eventos para apresentar os parâmetros
             '   usados na definição dos campos do Fato
